@@ -98,6 +98,13 @@ End Namespace
 Namespace Global.DevExpress.XtraGrid.Views.Base
     Public Class BaseView
         Inherits Component
+        Implements ISupportInitialize
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
     End Class
 
     Public Class CustomColumnDataEventArgs
@@ -266,7 +273,6 @@ Namespace Global.DevExpress.XtraGrid.Views.Grid
     ''' </summary>
     Public Class GridView
         Inherits BaseView
-        Implements ISupportInitialize
 
         Friend WithEvents Grid As New DataGridView With {.VirtualMode = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False, .MultiSelect = False}
         ' The items shown, copied when the DataSource is set, so that painting never reads a list
@@ -429,12 +435,6 @@ Namespace Global.DevExpress.XtraGrid.Views.Grid
                 LastFocusedRowHandle = FocusedRowHandle
                 RaiseEvent FocusedRowChanged(Me, New FocusedRowChangedEventArgs())
             End If
-        End Sub
-
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
     End Class
 End Namespace

@@ -1413,11 +1413,18 @@ Public Class Form1
                         </Query>
                     </QueryList>"
 
-            ' The read runs off the UI thread so the form keeps responding. The grid is bound only
-            ' after the read has finished.
+            ' The read runs off the UI thread so the form keeps responding. As for Open, the grid is
+            ' unbound and both ways to load are disabled until the read has finished, so no second
+            ' load fills the same list at the same time.
+            comboEventLog_Viewer.Enabled = 0
+            btnOpenEVTXFileView.Enabled = 0
+            GridControl_Viewer.DataSource = Nothing
+
             Await Task.Run(Sub() Me.RunQueryFile(Query, EventViewerResultsCollection))
 
             PopulateGrid(GridControl_Viewer, EventViewerResultsCollection)
+            comboEventLog_Viewer.Enabled = 1
+            btnOpenEVTXFileView.Enabled = 1
             GridView_Viewer.Focus()
         End If
     End Sub
@@ -1470,9 +1477,10 @@ Public Class Form1
                         </Query>
                     </QueryList>"
 
-            ' Disabling Open during the read keeps a second load from filling the same list at the
-            ' same time. The overlay covers the form until the grid is bound again.
+            ' Disabling Open and the drop-down during the read keeps a second load from filling the
+            ' same list at the same time. The overlay covers the form until the grid is bound again.
             btnOpenEVTXFileView.Enabled = 0
+            comboEventLog_Viewer.Enabled = 0
             Handle = ShowProgressPanel(Me)
 
             ' The grid is unbound before the worker clears and refills
@@ -1484,10 +1492,11 @@ Public Class Form1
 
             PopulateGrid(GridControl_Viewer, EventViewerResultsCollection)
 
-            ' The overlay is closed and the button re-enabled only after the grid has been
+            ' The overlay is closed and the controls re-enabled only after the grid has been
             ' rebound.
             CloseProgressPanel(Handle)
             btnOpenEVTXFileView.Enabled = 1
+            comboEventLog_Viewer.Enabled = 1
         End If
     End Sub
 

@@ -142,9 +142,10 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub ErrorPaths_AMissingLogAndAMissingSummaryField()
+    Public Sub ErrorPaths_AMissingLogAnUnreadableLogAndAMissingSummaryField()
         Using Logs As New LogFolder()
             Logs.WriteLog("Gone.evtx", LogFolder.EventXml(1, 4, 1, "System", "P", "PC"))
+            File.WriteAllBytes(Path.Combine(Logs.LogsFolder, "Broken.evtx"), New Byte(4095) {})
             Logs.WriteLog("Security.evtx", LogFolder.EventXml(4719, 0, 1, "Security", "Microsoft-Windows-Security-Auditing", "DC01",
                 "SubjectUserSid=S-1-5-18", "SubjectUserName=DC01$"))
 
@@ -163,6 +164,18 @@ Public Class FormTests
                 Dim Values() As String = Form.lbl_Values_Viewer.Text.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
                 Assert.Equal({"None", "Audit Success", "System audit policy was changed", "DC01$"}, Values.Take(4))
                 Assert.StartsWith("Error - ", Values(4))
+
+                ' An unreadable log holds its load at Form1's message box. Meanwhile the grid shows
+                ' none of the list being refilled, and once the box is closed the drop-down and Open
+                ' work again.
+                Form.comboEventLog_Viewer.SelectedItem = "Broken.evtx"
+                LogFolder.WaitFor(Function() Application.OpenForms.Count = 2)
+                Dim Box As Form = Application.OpenForms(1)
+                Assert.Equal("MessageBoxForm", Box.GetType.Name)
+                Assert.Null(Form.GridView_Viewer.GetRow(0))
+                Box.Invoke(Sub() Box.Close())
+                LogFolder.WaitFor(Function() Form.GridControl_Viewer.DataSource IsNot Nothing)
+                Assert.True(Form.comboEventLog_Viewer.Enabled AndAlso Form.btnOpenEVTXFileView.Enabled)
             End Using
         End Using
     End Sub

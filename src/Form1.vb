@@ -310,7 +310,9 @@ Public Class Form1
                     AdvancedTitlesStrBuilder.AppendLine("Keywords:")
                     AdvancedValuesStrBuilder.AppendLine(theRow.KeywordsDisplayNames(0))
                 Catch ex As Exception
-
+                    ' As for the task, keywords that cannot be named show "None", so the titles
+                    ' below keep their values.
+                    AdvancedValuesStrBuilder.AppendLine("None")
                 End Try
 
                 ' The event summary follows Task and Keywords in the same two labels.

@@ -115,8 +115,10 @@ Public Class FormTests
 
     <Fact>
     Public Sub FocusingAnEvent_FillsTheAdvancedPanelAndSetsTheColumns()
+        Dim NoKeywords As XElement = LogFolder.EventXml(4774, 0, 0, "Security", "Microsoft-Windows-Security-Auditing", "DC01")
+        NoKeywords.<System>.<Keywords>.Value = "0x0"
         Using Logs As New LogFolder()
-            Logs.WriteLog("Mixed.evtx",
+            Logs.WriteLog("Mixed.evtx", NoKeywords,
                 LogFolder.EventXml(7036, 4, 1, "System", "Service Control Manager", "SRV01", "param1=Spooler"),
                 LogFolder.EventXml(4624, 0, 2, "Security", "Microsoft-Windows-Security-Auditing", "DC01",
                     "SubjectUserName=DC01$", "TargetUserName=alice", "TargetLogonId=999", "LogonType=10",
@@ -137,6 +139,11 @@ Public Class FormTests
                 For Index As Integer = 0 To 5
                     Assert.Equal(Index, Form.GridView_Viewer.Columns(FieldNames(Index)).VisibleIndex)
                 Next
+
+                ' A Security event with no keyword names keeps each title beside its value.
+                Form.GridView_Viewer.FocusedRowHandle = 2
+                Assert.Equal("Task:|Keywords:|Short Message:|", Form.lbl_Titles_Viewer.Text.Replace(Environment.NewLine, "|"))
+                Assert.Equal("None|None|An account was mapped for logon|", Form.lbl_Values_Viewer.Text.Replace(Environment.NewLine, "|"))
             End Using
         End Using
     End Sub

@@ -22,6 +22,7 @@ Partial Class Form1
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.GridControl_Viewer = New DevExpress.XtraGrid.GridControl()
         Me.GridView_Viewer = New DevExpress.XtraGrid.Views.Grid.GridView()
@@ -37,7 +38,7 @@ Partial Class Form1
         Me.Label2 = New System.Windows.Forms.Label()
         Me.GroupControl1 = New DevExpress.XtraEditors.GroupControl()
         Me.lblFilenameViewer = New System.Windows.Forms.Label()
-        Me.ToolTip1 = New System.Windows.Forms.ToolTip()
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.LinkLabel1 = New System.Windows.Forms.LinkLabel()
         CType(Me.GridControl_Viewer, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.GridView_Viewer, System.ComponentModel.ISupportInitialize).BeginInit()

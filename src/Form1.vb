@@ -1402,7 +1402,6 @@ Public Class Form1
             LogToSearch = "C:\Windows\System32\winevt\logs\" & comboEventLog_Viewer.SelectedItem.ToString
             lblFilenameViewer.Text = "Selected Log: " & ReturnShortString(LogToSearch, 50)
 
-            Dim toolTip1 As New System.Windows.Forms.ToolTip()
             toolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
 
             ' The query selects every event (*) from the file named by LogToSearch. RunQueryFile
@@ -1468,7 +1467,6 @@ Public Class Form1
 
             lblFilenameViewer.Text = "Selected Log: " & ReturnShortString(LogToSearch, 50)
 
-            Dim toolTip1 As New System.Windows.Forms.ToolTip()
             toolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
 
             Query = "<QueryList>

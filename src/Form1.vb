@@ -200,16 +200,17 @@ Public Class Form1
         ' the grid starts with.
         LogFile_Viewer.ReverseDirection = True
         Try
-            Dim objReader As New EventLogReader(LogFile_Viewer)
-            ' read single entry from Event Reader.
-            Dim aRecord As EventRecord = objReader.ReadEvent()
+            Using objReader As New EventLogReader(LogFile_Viewer)
+                ' read single entry from Event Reader.
+                Dim aRecord As EventRecord = objReader.ReadEvent()
 
-            ' ReadEvent returns Nothing at the end of the log, which ends the loop.
-            Do While (Not aRecord Is Nothing)
-                ' Add record to collection
-                collectionname.Add(aRecord)
-                aRecord = objReader.ReadEvent() 'Read next record 
-            Loop
+                ' ReadEvent returns Nothing at the end of the log, which ends the loop.
+                Do While (Not aRecord Is Nothing)
+                    ' Add record to collection
+                    collectionname.Add(aRecord)
+                    aRecord = objReader.ReadEvent() 'Read next record 
+                Loop
+            End Using
         Catch ex As EventLogNotFoundException
             ' A log that cannot be found is reported only on the console, not to the user.
             Console.WriteLine("Error While reading the Event logs")

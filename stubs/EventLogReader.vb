@@ -41,6 +41,8 @@ Namespace Global.System.Diagnostics.Eventing.Reader
     ''' again; ReadEvent then hands them out one by one.
     ''' </summary>
     Public Class EventLogReader
+        Implements IDisposable
+
         Private Const LibEvtx As String = "libevtx.so.1"
         ' The XML of every record, in the order ReadEvent returns them.
         Private ReadOnly RecordsXml As New List(Of String)
@@ -141,6 +143,14 @@ Namespace Global.System.Diagnostics.Eventing.Reader
             NextRecord += 1
             Return New EventRecord(RecordsXml(NextRecord - 1))
         End Function
+
+        ''' <summary>
+        ''' The file is closed once it is read: Dispose lets go of the records' XML the reader holds.
+        ''' </summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            RecordsXml.Clear()
+            NextRecord = 0
+        End Sub
     End Class
 
     Public Class EventProperty

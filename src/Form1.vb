@@ -1408,8 +1408,8 @@ Public Class Form1
             ' The query selects every event (*) from the file named by LogToSearch. RunQueryFile
             ' passes the same file path to EventLogQuery together with this query text.
             Query = "<QueryList>
-                        <Query Id='0' Path='file://" & LogToSearch & "'>
-                            <Select Path='file://" & LogToSearch & "'>
+                        <Query Id='0' Path='file://" & System.Security.SecurityElement.Escape(LogToSearch) & "'>
+                            <Select Path='file://" & System.Security.SecurityElement.Escape(LogToSearch) & "'>
                             *
                             </Select>
                         </Query>
@@ -1471,8 +1471,8 @@ Public Class Form1
             toolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
 
             Query = "<QueryList>
-                        <Query Id='0' Path='file://" & LogToSearch & "'>
-                            <Select Path='file://" & LogToSearch & "'>
+                        <Query Id='0' Path='file://" & System.Security.SecurityElement.Escape(LogToSearch) & "'>
+                            <Select Path='file://" & System.Security.SecurityElement.Escape(LogToSearch) & "'>
                             *
                             </Select>
                         </Query>

@@ -1183,7 +1183,7 @@ Public Class Form1
 
                     AdvancedTitlesStrBuilder.AppendLine("Caller Process ID:")
                     If row.properties(7).value.ToString.StartsWith("0x") Then
-                        AdvancedValuesStrBuilder.AppendLine(Hex(row.properties(7).value.ToString))
+                        AdvancedValuesStrBuilder.AppendLine(Convert.ToInt32(row.properties(7).value.ToString, 16))
                     Else
                         AdvancedValuesStrBuilder.AppendLine(row.properties(7).value.ToString)
                     End If
@@ -1206,7 +1206,7 @@ Public Class Form1
 
                     AdvancedTitlesStrBuilder.AppendLine("Caller Process ID:")
                     If row.properties(7).value.ToString.StartsWith("0x") Then
-                        AdvancedValuesStrBuilder.AppendLine(Hex(row.properties(7).value.ToString))
+                        AdvancedValuesStrBuilder.AppendLine(Convert.ToInt32(row.properties(7).value.ToString, 16))
                     Else
                         AdvancedValuesStrBuilder.AppendLine(row.properties(7).value.ToString)
                     End If
@@ -1233,7 +1233,7 @@ Public Class Form1
 
                     AdvancedTitlesStrBuilder.AppendLine("Process ID:")
                     If row.properties(6).value.ToString.StartsWith("0x") Then
-                        AdvancedValuesStrBuilder.AppendLine(Hex(row.properties(6).value.ToString))
+                        AdvancedValuesStrBuilder.AppendLine(Convert.ToInt32(row.properties(6).value.ToString, 16))
                     Else
                         AdvancedValuesStrBuilder.AppendLine(row.properties(6).value.ToString)
                     End If
@@ -1259,7 +1259,7 @@ Public Class Form1
 
                     AdvancedTitlesStrBuilder.AppendLine("Process ID:")
                     If row.properties(6).value.ToString.StartsWith("0x") Then
-                        AdvancedValuesStrBuilder.AppendLine(Hex(row.properties(6).value.ToString))
+                        AdvancedValuesStrBuilder.AppendLine(Convert.ToInt32(row.properties(6).value.ToString, 16))
                     Else
                         AdvancedValuesStrBuilder.AppendLine(row.properties(6).value.ToString)
                     End If

@@ -668,14 +668,18 @@ Public Class Form1
 
     ''' <summary>
     ''' Summarises the audit policy change codes found in the text. The code maps 8448 to success
-    ''' removed, 8449 to success added, 8450 to failure removed and 8451 to failure added. Single
-    ''' changes are tested before pairs, and each single test excludes its partner. "%%8449, %%8451"
-    ''' fails the first four tests and gets "Success Added, Failure Added". A mix such as 8449 with
-    ''' 8450 stops at the second test and reads "Success Added". Text holding none of the codes is
-    ''' returned unchanged.
+    ''' removed, 8449 to success added, 8450 to failure removed and 8451 to failure added. A success
+    ''' and a failure change of different kinds, such as 8449 with 8450, are tested first and read
+    ''' "Success Added, Failure Removed". Single changes are tested next, each excluding its partner,
+    ''' so "%%8449, %%8451" gets "Success Added, Failure Added" from the pairs after them. Text
+    ''' holding none of the codes is returned unchanged.
     ''' </summary>
     Public Function AuditPolicyChanges(ByVal _AuditPolicyChanges As String)
-        If _AuditPolicyChanges.Contains("8448") And Not _AuditPolicyChanges.Contains("8450") Then
+        If _AuditPolicyChanges.Contains("8448") And _AuditPolicyChanges.Contains("8451") Then
+            Return ("Success Removed, Failure Added")
+        ElseIf _AuditPolicyChanges.Contains("8449") And _AuditPolicyChanges.Contains("8450") Then
+            Return ("Success Added, Failure Removed")
+        ElseIf _AuditPolicyChanges.Contains("8448") And Not _AuditPolicyChanges.Contains("8450") Then
             Return ("Success Removed")
         ElseIf _AuditPolicyChanges.Contains("8449") And Not _AuditPolicyChanges.Contains("8451") Then
             Return ("Success Added")

@@ -45,7 +45,7 @@ Public Class RuleTests
         Assert.Equal("Failure Added", Viewer.AuditPolicyChanges("%%8451"))
         Assert.Equal("Success Removed, Failure Removed", Viewer.AuditPolicyChanges("%%8448, %%8450"))
         Assert.Equal("Success Added, Failure Added", Viewer.AuditPolicyChanges("%%8449, %%8451"))
-        Assert.Equal("Success Added", Viewer.AuditPolicyChanges("%%8449, %%8450"))
+        Assert.Equal("Success Added, Failure Removed", Viewer.AuditPolicyChanges("%%8449, %%8450"))
         Assert.Equal("-", Viewer.AuditPolicyChanges("-"))
     End Sub
 

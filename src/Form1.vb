@@ -18,7 +18,7 @@ Imports System.Text.RegularExpressions
 Imports System.IO
 
 Public Class Form1
-    Dim Handle As IOverlaySplashScreenHandle = Nothing
+    Dim OverlayHandle As IOverlaySplashScreenHandle = Nothing
     Dim EventViewerResultsCollection As List(Of EventRecord) = New List(Of EventRecord)()
     Dim LogToSearch As String = ""
     Dim Query As String = ""
@@ -1486,7 +1486,7 @@ Public Class Form1
             ' same list at the same time. The overlay covers the form until the grid is bound again.
             btnOpenEVTXFileView.Enabled = 0
             comboEventLog_Viewer.Enabled = 0
-            Handle = ShowProgressPanel(Me)
+            OverlayHandle = ShowProgressPanel(Me)
 
             ' The grid is unbound before the worker clears and refills
             ' EventViewerResultsCollection. This keeps it from reading the list while another
@@ -1499,7 +1499,7 @@ Public Class Form1
 
             ' The overlay is closed and the controls re-enabled only after the grid has been
             ' rebound.
-            CloseProgressPanel(Handle)
+            CloseProgressPanel(OverlayHandle)
             btnOpenEVTXFileView.Enabled = 1
             comboEventLog_Viewer.Enabled = 1
         End If

@@ -1422,15 +1422,15 @@ Public Class Form1
             ' The read runs off the UI thread so the form keeps responding. As for Open, the grid is
             ' unbound and both ways to load are disabled until the read has finished, so no second
             ' load fills the same list at the same time.
-            comboEventLog_Viewer.Enabled = 0
-            btnOpenEVTXFileView.Enabled = 0
+            comboEventLog_Viewer.Enabled = False
+            btnOpenEVTXFileView.Enabled = False
             GridControl_Viewer.DataSource = Nothing
 
             Await Task.Run(Sub() Me.RunQueryFile(Query, EventViewerResultsCollection))
 
             PopulateGrid(GridControl_Viewer, EventViewerResultsCollection)
-            comboEventLog_Viewer.Enabled = 1
-            btnOpenEVTXFileView.Enabled = 1
+            comboEventLog_Viewer.Enabled = True
+            btnOpenEVTXFileView.Enabled = True
             GridView_Viewer.Focus()
         End If
     End Sub
@@ -1484,8 +1484,8 @@ Public Class Form1
 
             ' Disabling Open and the drop-down during the read keeps a second load from filling the
             ' same list at the same time. The overlay covers the form until the grid is bound again.
-            btnOpenEVTXFileView.Enabled = 0
-            comboEventLog_Viewer.Enabled = 0
+            btnOpenEVTXFileView.Enabled = False
+            comboEventLog_Viewer.Enabled = False
             OverlayHandle = ShowProgressPanel(Me)
 
             ' The grid is unbound before the worker clears and refills
@@ -1500,8 +1500,8 @@ Public Class Form1
             ' The overlay is closed and the controls re-enabled only after the grid has been
             ' rebound.
             CloseProgressPanel(OverlayHandle)
-            btnOpenEVTXFileView.Enabled = 1
-            comboEventLog_Viewer.Enabled = 1
+            btnOpenEVTXFileView.Enabled = True
+            comboEventLog_Viewer.Enabled = True
         End If
     End Sub
 

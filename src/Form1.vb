@@ -449,31 +449,31 @@ Public Class Form1
                 ' Translate looks the SID up as an NTAccount. Only when that lookup throws does
                 ' the table below supply a name.
                 Dim sid_ As New SecurityIdentifier(_SIDFromRegex.ToString)
-                SIDs = SIDs & sid_.Translate(GetType(NTAccount)).ToString & Chr(13) + Chr(10)
+                SIDs = SIDs & sid_.Translate(GetType(NTAccount)).ToString & vbCrLf
             Catch ex As Exception
                 ' These SIDs get fixed names from this table when they cannot be translated.
                 If _SIDFromRegex.ToString = "S-1-16-16384" Then
-                    SIDs = SIDs & "Mandatory Label\System Mandatory Level" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Mandatory Label\System Mandatory Level" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-16-12288" Then
-                    SIDs = SIDs & "Mandatory Label\High Mandatory Level" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Mandatory Label\High Mandatory Level" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-16-8448" Then
-                    SIDs = SIDs & "Mandatory Label\Medium Plus Mandatory Level" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Mandatory Label\Medium Plus Mandatory Level" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-16-8192" Then
-                    SIDs = SIDs & "Mandatory Label\Medium Mandatory Level" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Mandatory Label\Medium Mandatory Level" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-16-0" Then
-                    SIDs = SIDs & "Mandatory Label\Untrusted Mandatory Level" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Mandatory Label\Untrusted Mandatory Level" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-5-32-548" Then
-                    SIDs = SIDs & "Account Operators" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Account Operators" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-5-32-549" Then
-                    SIDs = SIDs & "Server Operators" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "Server Operators" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-5-32-554" Then
-                    SIDs = SIDs & "BUILTIN\Pre-Windows 2000 Compatible Access" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "BUILTIN\Pre-Windows 2000 Compatible Access" & vbCrLf
                 ElseIf _SIDFromRegex.ToString = "S-1-5-32-560" Then
-                    SIDs = SIDs & "BUILTIN\Windows Authorization Access Group" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "BUILTIN\Windows Authorization Access Group" & vbCrLf
                 Else
                     ' A SID with neither a translation nor a table entry is shown as found, back
                     ' inside its braces.
-                    SIDs = SIDs & "{" & _SIDFromRegex.ToString & "}" & Chr(13) + Chr(10)
+                    SIDs = SIDs & "{" & _SIDFromRegex.ToString & "}" & vbCrLf
                 End If
             End Try
         Next

@@ -236,7 +236,7 @@ Public Class Form1
         ' must stay identical to the Value1 texts of the four format rules in Form1_Load, or the
         ' colouring no longer matches any row.
         If e.Column.FieldName = "Level_DisplayName" AndAlso e.IsGetData AndAlso e.Column.UnboundExpression Is String.Empty Then
-            e.Value = GetLevelText((e.Row.Level))
+            e.Value = GetLevelText(e.Row.Level)
         ElseIf e.Column.FieldName = "Message" Then
             If e.IsGetData Then
                 ' The message is formatted only when the grid asks for a displayed cell, not when
@@ -352,16 +352,12 @@ Public Class Form1
         Select Case level
             Case 0, 4
                 levelText = "Information"
-                Exit Select
             Case 1
                 levelText = "Critical"
-                Exit Select
             Case 2
                 levelText = "Error"
-                Exit Select
             Case 3
                 levelText = "Warning"
-                Exit Select
         End Select
 
         Return levelText
@@ -710,7 +706,7 @@ Public Class Form1
         Dim parsed = XElement.Parse(record.ToXml())
         Dim elements As IEnumerable(Of XElement) = Nothing
         Try
-            elements = parsed.Elements(ns + "EventData").Elements(ns + "Data").Where(Function(el) el.Attribute("Name") = valuename).[Select](Function(el) el)
+            elements = parsed.Elements(ns + "EventData").Elements(ns + "Data").Where(Function(el) el.Attribute("Name") = valuename)
         Catch ex As Exception
 
         End Try

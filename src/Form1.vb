@@ -536,8 +536,7 @@ Public Class Form1
     ''' before each test, so GUIDs in any letter case match. Unknown text comes back upper-cased.
     ''' </summary>
     Public Function Category(ByVal _Category As String)
-        Dim boolResponse As Boolean = True
-        Select Case boolResponse
+        Select Case True
             Case _Category.ToUpper.Contains("0CCE9210-69AE-11D9-BED3-505054503030")
                 Return ("System > Security State Change")
             Case _Category.ToUpper.Contains("0CCE9211-69AE-11D9-BED3-505054503030")
@@ -1378,10 +1377,7 @@ Public Class Form1
     ''' Shows the overlay over the given control and returns its handle for CloseProgressPanel.
     ''' </summary>
     Private Function ShowProgressPanel(ByVal ControlName As Control) As IOverlaySplashScreenHandle
-        Dim handleA As IOverlaySplashScreenHandle
-
-        handleA = SplashScreenManager.ShowOverlayForm(ControlName)
-        Return handleA
+        Return SplashScreenManager.ShowOverlayForm(ControlName)
     End Function
 
     ''' <summary>
@@ -1437,8 +1433,6 @@ Public Class Form1
     ''' </summary>
     Private Async Sub btnOpenEVTXFileView_Click(sender As Object, e As EventArgs) Handles btnOpenEVTXFileView.Click
         Dim Log As OpenFileDialog = New OpenFileDialog
-        Dim strFilename As String = Nothing
-        Dim strOrigFilename As String = Nothing
 
         ' Define title of OSD windows
         Log.Title = "Choose file To open"
@@ -1457,14 +1451,8 @@ Public Class Form1
 
         ' Open the selected file
         If Log.ShowDialog() = DialogResult.OK Then
-            ' Full path of the selected file
-            strFilename = Log.FileName
-
-            ' File name of the selected file without its path
-            strOrigFilename = Log.SafeFileName
-
             ' Any .evtx path can be opened here, not only files in the logs folder.
-            LogToSearch = strFilename
+            LogToSearch = Log.FileName
 
             lblFilenameViewer.Text = "Selected Log: " & ReturnShortString(LogToSearch, 50)
 

@@ -426,7 +426,7 @@ Public Class Form1
             Case "20000000" : Return ("ADS Right Generic Execute")
             Case "10000000" : Return ("ADS Right Generic All")
             Case Else
-                Return (_AccessMask.ToString)
+                Return (_AccessMask)
         End Select
     End Function
 
@@ -526,7 +526,7 @@ Public Class Form1
             Case "0xC0000413", "0xc0000413"
                 Return ("The machine you are logging onto is protected by an authentication firewall. The specified account is not allowed to authenticate to the machine")
             Case Else
-                Return (_SubStatus.ToString)
+                Return (_SubStatus)
         End Select
     End Function
 
@@ -656,7 +656,7 @@ Public Class Form1
             Case _Category.ToUpper.Contains("0CCE9242-69AE-11D9-BED3-505054503030")
                 Return ("Account Logon > Kerberos Authentication Service")
             Case Else
-                Return (_Category.ToString.ToUpper)
+                Return (_Category.ToUpper)
         End Select
 
     End Function
@@ -686,10 +686,8 @@ Public Class Form1
             Return ("Success Removed, Failure Removed")
         ElseIf _AuditPolicyChanges.Contains("8449") And _AuditPolicyChanges.Contains("8451") Then
             Return ("Success Added, Failure Added")
-        ElseIf _AuditPolicyChanges.Contains("8448") = False Or _AuditPolicyChanges.Contains("8449") = False Or _AuditPolicyChanges.Contains("8450") = False Or _AuditPolicyChanges.Contains("8451") = False Then
-            Return (_AuditPolicyChanges.ToString)
         Else
-            Return (_AuditPolicyChanges.ToString)
+            Return (_AuditPolicyChanges)
         End If
     End Function
 

@@ -1397,7 +1397,7 @@ Public Class Form1
             LogToSearch = "C:\Windows\System32\winevt\logs\" & comboEventLog_Viewer.SelectedItem.ToString
             lblFilenameViewer.Text = "Selected Log: " & ReturnShortString(LogToSearch, 50)
 
-            toolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
+            ToolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
 
             ' The query selects every event (*) from the file named by LogToSearch. RunQueryFile
             ' passes the same file path to EventLogQuery together with this query text.
@@ -1454,7 +1454,7 @@ Public Class Form1
 
             lblFilenameViewer.Text = "Selected Log: " & ReturnShortString(LogToSearch, 50)
 
-            toolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
+            ToolTip1.SetToolTip(lblFilenameViewer, LogToSearch)
 
             Query = "<QueryList>
                         <Query Id='0' Path='file://" & System.Security.SecurityElement.Escape(LogToSearch) & "'>

@@ -41,54 +41,54 @@ Public Class Form1
 
         ' TimeCreated, Id, ProviderName and MachineName are EventRecord properties, so the grid
         ' reads these columns directly from each record.
-        Dim Col4 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("TimeCreated")
-        Col4.Caption = "Time Created"
-        Col4.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
+        Dim ColTimeCreated As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("TimeCreated")
+        ColTimeCreated.Caption = "Time Created"
+        ColTimeCreated.DisplayFormat.FormatType = DevExpress.Utils.FormatType.DateTime
         ' Dates are always shown day first, whatever the culture.
-        Col4.DisplayFormat.FormatString = "dd/MM/yyyy HH:mm:ss"
-        Col4.Width = 120
-        Col4.MaxWidth = 120
-        Col4.OptionsColumn.AllowEdit = False
-        Col4.OptionsColumn.AllowShowHide = False
-        Col4.Visible = True
+        ColTimeCreated.DisplayFormat.FormatString = "dd/MM/yyyy HH:mm:ss"
+        ColTimeCreated.Width = 120
+        ColTimeCreated.MaxWidth = 120
+        ColTimeCreated.OptionsColumn.AllowEdit = False
+        ColTimeCreated.OptionsColumn.AllowShowHide = False
+        ColTimeCreated.Visible = True
 
-        Dim Col1 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Id")
-        Col1.Caption = "Event ID"
-        Col1.Width = 60
-        Col1.MaxWidth = 60
-        Col1.OptionsColumn.AllowEdit = False
-        Col1.OptionsColumn.AllowShowHide = False
-        Col1.Visible = True
+        Dim ColId As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Id")
+        ColId.Caption = "Event ID"
+        ColId.Width = 60
+        ColId.MaxWidth = 60
+        ColId.OptionsColumn.AllowEdit = False
+        ColId.OptionsColumn.AllowShowHide = False
+        ColId.Visible = True
 
-        Dim Col2 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("ProviderName")
-        Col2.Caption = "Source"
-        Col2.Width = 190
-        Col2.MaxWidth = 190
-        Col2.OptionsColumn.AllowEdit = False
-        Col2.Visible = True
+        Dim ColProviderName As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("ProviderName")
+        ColProviderName.Caption = "Source"
+        ColProviderName.Width = 190
+        ColProviderName.MaxWidth = 190
+        ColProviderName.OptionsColumn.AllowEdit = False
+        ColProviderName.Visible = True
 
-        Dim Col3 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Level_DisplayName")
-        Col3.Caption = "Level"
-        Col3.Width = 80
-        Col3.MaxWidth = 80
-        Col3.OptionsColumn.AllowEdit = False
-        Col3.Visible = True
+        Dim ColLevel As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Level_DisplayName")
+        ColLevel.Caption = "Level"
+        ColLevel.Width = 80
+        ColLevel.MaxWidth = 80
+        ColLevel.OptionsColumn.AllowEdit = False
+        ColLevel.Visible = True
         ' Level_DisplayName and Message are not EventRecord properties. These columns are unbound
         ' and are filled in CustomUnboundColumnData.
-        Col3.UnboundType = UnboundColumnType.String
+        ColLevel.UnboundType = UnboundColumnType.String
 
-        Dim Col5 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("MachineName")
-        Col5.Caption = "Computer"
-        Col5.Width = 120
-        Col5.MaxWidth = 120
-        Col5.OptionsColumn.AllowEdit = False
-        Col5.Visible = True
+        Dim ColMachineName As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("MachineName")
+        ColMachineName.Caption = "Computer"
+        ColMachineName.Width = 120
+        ColMachineName.MaxWidth = 120
+        ColMachineName.OptionsColumn.AllowEdit = False
+        ColMachineName.Visible = True
 
-        Dim Col6 As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Message")
-        Col6.Caption = "Message"
-        Col6.Width = 60
-        Col6.Visible = True
-        Col6.UnboundType = UnboundColumnType.String
+        Dim ColMessage As DevExpress.XtraGrid.Columns.GridColumn = GridView_Viewer.Columns.AddField("Message")
+        ColMessage.Caption = "Message"
+        ColMessage.Width = 60
+        ColMessage.Visible = True
+        ColMessage.UnboundType = UnboundColumnType.String
 
         ' Long messages open in a read-only popup memo instead of stretching the narrow Message
         ' column.
@@ -99,7 +99,7 @@ Public Class Form1
         meEdit.PopupFormMinSize = New Size(550, 400)
 
         GridControl_Viewer.RepositoryItems.Add(meEdit)
-        Col6.ColumnEdit = meEdit
+        ColMessage.ColumnEdit = meEdit
 
         GridControl_Viewer.UseEmbeddedNavigator = True
         ' Obtain the DevExpress.XtraEditors.EmbeddedNavigator component.
@@ -131,7 +131,7 @@ Public Class Form1
         ' They compare against the strings GetLevelText returns.
         Dim BtnFormatCriticalRule As New DevExpress.XtraGrid.GridFormatRule()
         Dim BtnFormatCriticalCondition As New DevExpress.XtraEditors.FormatConditionRuleValue()
-        BtnFormatCriticalRule.Column = Col3
+        BtnFormatCriticalRule.Column = ColLevel
         BtnFormatCriticalCondition.Appearance.BackColor = Color.IndianRed
         BtnFormatCriticalCondition.Condition = FormatCondition.Equal
         BtnFormatCriticalCondition.Value1 = "Critical"
@@ -142,7 +142,7 @@ Public Class Form1
 
         Dim BtnFormatErrorRule As New DevExpress.XtraGrid.GridFormatRule()
         Dim BtnFormatErrorCondition As New DevExpress.XtraEditors.FormatConditionRuleValue()
-        BtnFormatErrorRule.Column = Col3
+        BtnFormatErrorRule.Column = ColLevel
         BtnFormatErrorCondition.Appearance.BackColor = Color.Orange
         BtnFormatErrorCondition.Condition = FormatCondition.Equal
         BtnFormatErrorCondition.Value1 = "Error"
@@ -152,7 +152,7 @@ Public Class Form1
 
         Dim BtnFormatWarningRule As New DevExpress.XtraGrid.GridFormatRule()
         Dim BtnFormatWarningCondition As New DevExpress.XtraEditors.FormatConditionRuleValue()
-        BtnFormatWarningRule.Column = Col3
+        BtnFormatWarningRule.Column = ColLevel
         BtnFormatWarningCondition.Appearance.BackColor = Color.Yellow
         BtnFormatWarningCondition.Condition = FormatCondition.Equal
         BtnFormatWarningCondition.Value1 = "Warning"
@@ -162,7 +162,7 @@ Public Class Form1
 
         Dim BtnFormatInfoRule As New DevExpress.XtraGrid.GridFormatRule()
         Dim BtnFormatInfoCondition As New DevExpress.XtraEditors.FormatConditionRuleValue()
-        BtnFormatInfoRule.Column = Col3
+        BtnFormatInfoRule.Column = ColLevel
         BtnFormatInfoCondition.Appearance.BackColor = Color.LightGreen
         BtnFormatInfoCondition.Condition = FormatCondition.Equal
         BtnFormatInfoCondition.Value1 = "Information"

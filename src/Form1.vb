@@ -1338,7 +1338,6 @@ Public Class Form1
     ''' " ... ".
     ''' </summary>
     Shared Function ReturnShortString(str As String, maxLength As Integer) As String
-        Dim newLength As Integer
         Dim newLeftCutoff As Integer
         Dim newRightCutoff As Integer
 
@@ -1356,8 +1355,7 @@ Public Class Form1
         ' maxLength / 2 - 2.5 is a Double, and assigning it to an Integer rounds it with banker's
         ' rounding. For maxLength 50 that is 22.5, which becomes 22. The result is then 22 leading
         ' characters, the five-character " ... " and 22 trailing characters, 49 in all.
-        newLength = maxLength / 2 - 2.5
-        newLeftCutoff = newLength
+        newLeftCutoff = maxLength / 2 - 2.5
         ' The right cutoff uses the same rounded half. For an 80-character path it is 80 - 22 =
         ' 58, so Substring(58) keeps the last 22 characters.
         newRightCutoff = str.Length - CInt(maxLength / 2 - 2.5)
